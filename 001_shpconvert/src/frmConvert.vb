@@ -534,8 +534,7 @@ Friend Class frmConvert
 						Dim intCurrrentStringNumber As Integer
 						Dim strCurrentLine As String
 						Dim arrWords() As String
-						' The piece after the last CrLf is not examined.
-						For intCurrrentStringNumber = 0 To arrClipboardLines.GetUpperBound(0) - 1
+						For intCurrrentStringNumber = 0 To arrClipboardLines.GetUpperBound(0)
 							strCurrentLine = arrClipboardLines(intCurrrentStringNumber)
 							strCurrentLine = Replace(strCurrentLine, vbTab, " ")
 							strCurrentLine = Trim(strCurrentLine)

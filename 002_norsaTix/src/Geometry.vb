@@ -241,7 +241,7 @@ Public Module Geometry
             PrevPoint = CurPoint : CurPoint = Polar(Center, Diameter / 2, AngleBetweenPoints * i)
             ' A point identical to the previous one is skipped, so a tiny diameter can shorten the
             ' result. Fewer than three points then raises the error below.
-            If i > 0 And Distance2D(PrevPoint.X, PrevPoint.Y, CurPoint.X, CurPoint.Y) > 0 Then
+            If i = 0 Or Distance2D(PrevPoint.X, PrevPoint.Y, CurPoint.X, CurPoint.Y) > 0 Then
                 ReDim Preserve Result(Result.Length) : Result(Result.Length - 1) = CurPoint
             End If
         Next i
@@ -269,6 +269,7 @@ Public Module Geometry
                                      ByRef RotationAngle As Double, _
                                      ByRef Multiplyer As Double)
 
+        Dim PointAngleChange As Double
         Dim SourceCenterX As Double, SourceCenterY As Double, DestCenterX As Double, DestCenterY As Double, RotationAngleSummary As Double, i As Integer, SourceSubstract As New Point2D, DestSubstract As New Point2D, SourceBasePoint As New Point2D, DestBasePoint As New Point2D, PointCount As Integer
 
         ' Both arrays must have the same bounds because source and destination coordinates are
@@ -312,10 +313,13 @@ Public Module Geometry
             DestSubstract.X = DestPoints(i + 0) : DestSubstract.Y = DestPoints(i + 1)
             ' A point that coincides with a centre makes the angle function throw. It then adds
             ' zero but still counts in the divisor below.
-            Try : RotationAngleSummary += AngleBetweenTwoPointsInDegrees(DestBasePoint, DestSubstract) - AngleBetweenTwoPointsInDegrees(SourceBasePoint, SourceSubstract)
+            Try : PointAngleChange = AngleBetweenTwoPointsInDegrees(DestBasePoint, DestSubstract) - AngleBetweenTwoPointsInDegrees(SourceBasePoint, SourceSubstract)
+                ' Each change is brought into (-180, 180], so a turn past 0 degrees is not 360 off.
+                If PointAngleChange > 180 Then PointAngleChange -= 360
+                If PointAngleChange <= -180 Then PointAngleChange += 360
+                RotationAngleSummary += PointAngleChange
             Catch nfex As Exception : RotationAngleSummary += 0 : End Try
         Next i
-        ' The per-point differences are not wrapped, so the mean can be negative.
         RotationAngle = RotationAngleSummary / PointCount
         'средний угол поворота
 

@@ -247,8 +247,12 @@ Public Module TextProcessing
             End If
         Next
 
-        ' If every piece was empty and dropped, as with "," and RespectEmptyStrings False, the
-        ' array has no elements. Only Nothing or empty input gives the one-element array.
+        ' If every piece was empty and dropped, as with "," and RespectEmptyStrings False, one
+        ' empty string is returned, as for Nothing or empty input.
+        If ReturningValue.Length = 0 Then
+            ReDim ReturningValue(0)
+            ReturningValue(0) = String.Empty
+        End If
         Return ReturningValue
     End Function
 

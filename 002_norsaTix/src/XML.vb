@@ -5,7 +5,7 @@ Public Module XML
     Private Function ExtractXMLInnerContent(ByVal Source As String, ByVal Tag As String) As String
         If Source Is Nothing Then Source = String.Empty
         Dim strProcessing As String = Source
-        If strProcessing.Length > ("</" + Tag + ">").Length + ("<" + Tag + ">").Length Then
+        If strProcessing.Length >= ("</" + Tag + ">").Length + ("<" + Tag + ">").Length Then
             strProcessing = Left(strProcessing, strProcessing.Length - ("</" + Tag + ">").Length)
             strProcessing = Right(strProcessing, strProcessing.Length - ("<" + Tag + ">").Length)
         End If
@@ -68,17 +68,17 @@ Public Module XML
             FinalPart = "<" + Tag + PartsByEndTag(0) + "</" + Tag + ">"
             ' Here everything is got together and returned back
             If OnlyInnerContent Then FinalPart = ExtractXMLInnerContent(FinalPart, Tag)
-            ReadMultipleXMLTags.Add(FinalPart)
             ' Repeating process for the non-paired tags (opened in <>, closed in />)
             If PartsByEndTag.Length < 2 Then
                 PartsByEndTag = PartsByStartTag(i).Split(New String() {"/>"}, StringSplitOptions.None)
-                ReadMultipleXMLTags.Add("<" + Tag + PartsByEndTag(0) + "/>")
+                FinalPart = "<" + Tag + PartsByEndTag(0) + "/>"
             End If
             ' Действительно бросать исключение, если тэг такой на различных уровнях по 
             ' сто раз открыт, и нет ни одного закрытия?
             If PartsByEndTag.Length < 2 Then Throw New Exception(
                 "Не найден закрывающий тэг для тэга " + Tag
                 )
+            ReadMultipleXMLTags.Add(FinalPart)
         Next
     End Function
 
@@ -120,21 +120,22 @@ Public Module XML
 
     ''' <summary>
     ''' True selects the symbol-to-code direction and False the reverse. The two tables pair entries
-    ''' by index, so they must keep the same length and order.
+    ''' by index, so they must keep the same length and order; "&" stands first, so that it is
+    ''' coded first and, the table being read backwards, decoded last.
     ''' </summary>
     Public Function PrepareXMLContent(ByVal InputString As String, _
                                       ByVal PlainToXMLorViceVersa As Boolean) As String
-        Dim SpecialSymbols() As String = {"<", "&", ">", """", "'"}
-        Dim SpecialSymbolCodes() As String = {"&lt", "&amp", "&gt", "&quot", "&apos"}
-        PrepareXMLContent = String.Empty
+        Dim SpecialSymbols() As String = {"&", "<", ">", """", "'"}
+        Dim SpecialSymbolCodes() As String = {"&amp", "&lt", "&gt", "&quot", "&apos"}
         ' Nothing is treated as an empty string.
         If InputString Is Nothing Then InputString = String.Empty
+        PrepareXMLContent = InputString
         Dim Length As Integer = SpecialSymbols.Length
         For i As Integer = 0 To Length - 1
             If PlainToXMLorViceVersa Then
-                PrepareXMLContent = InputString.Replace(SpecialSymbols(i), SpecialSymbolCodes(i))
+                PrepareXMLContent = PrepareXMLContent.Replace(SpecialSymbols(i), SpecialSymbolCodes(i))
             Else
-                PrepareXMLContent = InputString.Replace(SpecialSymbolCodes(i), SpecialSymbols(i))
+                PrepareXMLContent = PrepareXMLContent.Replace(SpecialSymbolCodes(Length - 1 - i), SpecialSymbols(Length - 1 - i))
             End If
         Next
     End Function
