@@ -137,7 +137,7 @@ Public Module Geometry
             R = (dblParameterA * T0.X + dblParameterB * T0.Y + dblParameterC) / a1
             ' LaysOnDirect is set only here and only for an exact zero, so points outside the
             ' segment never get it.
-            If R < 0 Then R = -R : RightSideFromDirect = True Else : RightSideFromDirect = False : If R = 0 Then LaysOnDirect = True
+            If R < 0 Then R = -R : RightSideFromDirect = True Else RightSideFromDirect = False : If R = 0 Then LaysOnDirect = True
 
         End If
 
