@@ -6,20 +6,18 @@ Public Class ShpConvertTests
     Private Const Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
     Private Shared ReadOnly FormType As Type = Assembly.Load("shpconvert").GetType("shp_convert.frmConvert")
     Private Shared ReadOnly Extensions() As String = {".shp", ".shx", ".dbf"}
-    ' The folder is emptied before each test and kept after it, because Mono's file dialog starts in
-    ' the folder last chosen.
-    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "shpconvert-tests")
+    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
     Private ReadOnly Source As String = Path.Combine(Folder, "roads")
     Private Form As Form
 
     Public Sub New()
-        If Directory.Exists(Folder) Then Directory.Delete(Folder, True)
         Directory.CreateDirectory(Folder)
         WriteSource(5)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Form?.Dispose()
+        Directory.Delete(Folder, True)
     End Sub
 
     Private Shared Function BigEndian(ByVal Number As Integer) As Byte()
