@@ -156,6 +156,13 @@ Public Class ShpConvertTests
     Public Sub MergingChosenRecordsRenumbersThemInTheOrderNamed()
         Convert("3, 2-1", False, False, True)
         AssertWritten("_converted", {3, 2, 1}, 5)
+        ' With no .shx and no .dbf beside it, the .shp alone is written.
+        For Each Name In Directory.GetFiles(Folder).Where(Function(f) Not f.EndsWith("roads.shp"))
+            File.Delete(Name)
+        Next
+        Assert.Empty(Boxes.Answer(Sub() Convert("3, 2-1", False, False, True)))
+        Assert.Equal(Shapefile({3, 2, 1}, 5)(0), File.ReadAllBytes(Source & "_converted.shp"))
+        Assert.Equal(2, Directory.GetFiles(Folder).Length)
     End Sub
 
     <Fact>

@@ -438,13 +438,17 @@ Friend Class frmConvert
 					WriteAsBigEndian(bytesPRJ, 24, CInt(bytesPRJ.Length / 2))
 					My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_converted.shp", bytesPRJ, False)
 
-					WriteAsBigEndian(bytesNewSHX, 24, CInt(bytesNewSHX.Length / 2))
-					My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_converted.shx", bytesNewSHX, False)
+					If boolHasSHX = True Then
+						WriteAsBigEndian(bytesNewSHX, 24, CInt(bytesNewSHX.Length / 2))
+						My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_converted.shx", bytesNewSHX, False)
+					End If
 
-					WriteAsLittleEndian(arrOldDBF, 4, lngDBFRecCount)
-					ReDim Preserve arrOldDBF(arrOldDBF.Length)
-					arrOldDBF(arrOldDBF.Length - 1) = 26
-					My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_converted.dbf", arrOldDBF, False)
+					If boolHasDBF = True Then
+						WriteAsLittleEndian(arrOldDBF, 4, lngDBFRecCount)
+						ReDim Preserve arrOldDBF(arrOldDBF.Length)
+						arrOldDBF(arrOldDBF.Length - 1) = 26
+						My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_converted.dbf", arrOldDBF, False)
+					End If
 				End If
 				UI.BannerRestore()
 			End If
