@@ -125,6 +125,12 @@ Public Class NorsaTixTests
             Assert.Equal(Turn, Angle, 9)
             Assert.Equal(2, Scale, 9)
         Next
+        ' A point on the source centre counts 1 in the scale.
+        Dim Square() As Double = {0, 0, 0, 2, 0, 2, 2, 0, 2, 1, 1}
+        Dim Grown() As Double = {0, -1, -1, 3, -1, 3, 3, -1, 3, 1, 1}
+        Dim Centre() As Double = Nothing, Turned, Grew As Double
+        TransformCoefficients(Square, Grown, Centre, Nothing, Turned, Grew)
+        Assert.Equal(1.8, Grew, 9)
         Dim Few() As Double = {0, 1, 0, 0, 1, -1, 0}
         Assert.Throws(Of Exception)(Sub() TransformCoefficients(Few, Few, Nothing, Nothing, 0, 0))
         Assert.Throws(Of Exception)(Sub() TransformCoefficients(Source, Few, Nothing, Nothing, 0, 0))
@@ -133,25 +139,25 @@ Public Class NorsaTixTests
     <Fact>
     Public Sub ReadingXMLFindsTagsAndAttributes()
         Assert.Equal("<a>1</a>", ReadSingleXMLTag("<r><a>1</a><a>2</a></r>", "a", False))
-        Assert.Equal("1", ReadSingleXMLTag("<r><a>1</a><a>2</a></r>", "a", True))
+        Assert.Equal("1", ReadSingleXMLTag("<r><ab>0</ab><a id=""7"">1</a><a>2</a></r>", "a", True))
         Assert.Equal("", ReadSingleXMLTag("<r><p></p></r>", "p", True))
         Assert.Equal("<p a=""1""/>", ReadSingleXMLTag("<r><p a=""1""/></r>", "p", True))
         Assert.Throws(Of Exception)(Function() ReadSingleXMLTag("<r></r>", "p", False))
         Assert.Throws(Of Exception)(Function() ReadSingleXMLTag("<r><p></r>", "p", False))
-        Assert.Equal({"1", "2"}, ReadMultipleXMLTags("<r><a>1</a><a>2</a></r>", "a", True))
+        Assert.Equal({"1", "2"}, ReadMultipleXMLTags("<r><a>1</a><ab>0</ab><a id=""7"">2</a></r>", "a", True))
         Assert.Equal({"<p a=""1""/>", "<p a=""2""/>"}, ReadMultipleXMLTags("<r><p a=""1""/><p a=""2""/></r>", "p", False))
         Assert.Throws(Of Exception)(Function() ReadMultipleXMLTags("<r></r>", "p", False))
-        Assert.Equal("x<y", ReadXMLAttribute("<p b=""0"" a=""x&lty""/>", "a"))
+        Assert.Equal("x<y", ReadXMLAttribute("<p b=""0"" a=""x&lt;y""/>", "a"))
         Assert.Throws(Of Exception)(Function() ReadXMLAttribute("<p b=""0""/>", "a"))
     End Sub
 
     <Fact>
     Public Sub WritingXMLCodesSpecialSymbolsBothWays()
         Assert.Equal("<?xml version='1.0' encoding='windows-1251' standalone='yes'?>" & vbCrLf, WriteXMLHeader())
-        Assert.Equal("<t>" & vbCrLf & "a&ltb&ampc&gt&aposd&quot" & vbCrLf & "</t>" & vbCrLf, WriteXMLElement("t", "a<b&c>'d"""))
-        Assert.Equal("a&ltb&ampc&gt&aposd&quot", PrepareXMLContent("a<b&c>'d""", True))
-        Assert.Equal("a<b&c>'d""", PrepareXMLContent("a&ltb&ampc&gt&aposd&quot", False))
-        Assert.Equal("&lt", PrepareXMLContent(PrepareXMLContent("&lt", True), False))
+        Assert.Equal("<t>" & vbCrLf & "a&lt;b&amp;c&gt;&apos;d&quot;" & vbCrLf & "</t>" & vbCrLf, WriteXMLElement("t", "a<b&c>'d"""))
+        Assert.Equal("a&lt;b&amp;c&gt;&apos;d&quot;", PrepareXMLContent("a<b&c>'d""", True))
+        Assert.Equal("a<b&c>'d""", PrepareXMLContent("a&lt;b&amp;c&gt;&apos;d&quot;", False))
+        Assert.Equal("&lt;", PrepareXMLContent(PrepareXMLContent("&lt;", True), False))
         Assert.Equal("", PrepareXMLContent(Nothing, True))
     End Sub
 
@@ -165,6 +171,10 @@ Public Class NorsaTixTests
         Assert.Equal("a-b-c" & vbLf, RemoveSpacesFromString("a b" & vbTab & "c" & vbLf, "-"))
         Assert.Equal("", RemoveSpacesFromString(Nothing, "-"))
         Assert.Equal("a.b.c", RemoveDeniedSymbols("a-b+c", {"-", "+"}, "."))
+        ' A placeholder that holds the symbol itself, as a doubled quote does.
+        Dim Doubled = Task.Run(Function() RemoveDeniedSymbols("it's", {"'"}, "''"))
+        Assert.True(Doubled.Wait(10000))
+        Assert.Equal("it''s", Doubled.Result)
         Assert.Equal("abc", UnBrace("(abc)", "(", ")"))
         Assert.Equal("", UnBrace("()", "(", ")"))
         Assert.Equal("(abc", UnBrace("(abc", "(", ")"))
@@ -207,6 +217,9 @@ Public Class NorsaTixTests
         File.AppendAllText(Path.Combine(Folder, "run0002.txt"), New String("x"c, 1000000))
         Second.LogEvent("T", "E")
         Assert.Equal("# T" & vbCrLf & "E" & vbCrLf, File.ReadAllText(Path.Combine(Folder, "run0003.txt"), Cp1251))
+        ' A name with no extension keeps its folder and gets no dot.
+        Second.StartLog(Path.Combine(Folder, "run"), "Без")
+        Assert.True(File.Exists(Path.Combine(Folder, "run0001")))
         Directory.Delete(Folder, True)
     End Sub
 

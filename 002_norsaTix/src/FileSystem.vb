@@ -48,7 +48,7 @@ Public Module FileSystem
         Public Sub UnGet()
             'фактически, поток на 1 позицию назад не перематывается, а просто поднимается флаг повторной выдачи строки при следующем запросе чтения строки
             If boolUnGetFlag = False Then boolUnGetFlag = True
-            If boolAllowEndOfStream And objStreamReader.EndOfStream Then
+            If objStreamReader.EndOfStream Then
                 boolAllowEndOfStream = False
             Else
                 boolAllowEndOfStream = True

@@ -327,7 +327,9 @@ Public Module Geometry
         For i = LBound(SourcePoints, 1) + 1 To UBound(SourcePoints, 1) Step 2
             ' Each term is the ratio of a point's distance from the destination centre to its
             ' distance from the source centre; 2 before and 5 after gives 2.5.
-            Try : Multiplyer += Distance2D(DestCenterX, DestCenterY, DestPoints(i + 0), DestPoints(i + 1)) / Distance2D(SourceCenterX, SourceCenterY, SourcePoints(i + 0), SourcePoints(i + 1))
+            ' Dividing Doubles by zero does not throw, so a point on the source centre throws here.
+            Try : If Distance2D(SourceCenterX, SourceCenterY, SourcePoints(i + 0), SourcePoints(i + 1)) = 0 Then Throw New DivideByZeroException()
+                Multiplyer += Distance2D(DestCenterX, DestCenterY, DestPoints(i + 0), DestPoints(i + 1)) / Distance2D(SourceCenterX, SourceCenterY, SourcePoints(i + 0), SourcePoints(i + 1))
             Catch dbze As Exception : Multiplyer += 1 : End Try
         Next i
 

@@ -56,6 +56,8 @@ Public Module TextProcessing
         For I = 0 To Denieds.Length - 1
             Do While Ns.Contains(Denieds(I))
                 Ns = Ns.Replace(Denieds(I), PlaceholderForImproperCharacters)
+                ' A placeholder that holds the symbol puts it back, so one pass is all then.
+                If InStr(PlaceholderForImproperCharacters, Denieds(I)) > 0 Then Exit Do
             Loop
         Next I
         ' The result can only be empty if the placeholder is empty and every character was denied.
@@ -95,6 +97,7 @@ Public Module TextProcessing
         For I = 0 To Denieds.Length - 1
             Do While ReturningResult.Contains(Denieds(I))
                 ReturningResult = ReturningResult.Replace(Denieds(I), PlaceholderForImproperCharacters)
+                If InStr(PlaceholderForImproperCharacters, Denieds(I)) > 0 Then Exit Do
             Loop
         Next I
 
@@ -127,6 +130,7 @@ Public Module TextProcessing
         For I = 0 To DeniedSymbols.Length - 1
             Do While ReturningResult.Contains(DeniedSymbols(I))
                 ReturningResult = ReturningResult.Replace(DeniedSymbols(I), PlaceholderForImproperCharacters)
+                If InStr(PlaceholderForImproperCharacters, DeniedSymbols(I)) > 0 Then Exit Do
             Loop
         Next I
 

@@ -1,13 +1,13 @@
 Public Module XML
     ' This rudimentary and quite unoptimal procedure gets everything between 
-    ' tags given in the "Tag" string parameter ("<" + Tag + ">" and "</" + 
-    ' Tag  +  ">").
+    ' tags given in the "Tag" string parameter (the start tag "<" + Tag, with any
+    ' attributes, up to its ">", and "</" + Tag  +  ">").
     Private Function ExtractXMLInnerContent(ByVal Source As String, ByVal Tag As String) As String
         If Source Is Nothing Then Source = String.Empty
         Dim strProcessing As String = Source
         If strProcessing.Length >= ("</" + Tag + ">").Length + ("<" + Tag + ">").Length Then
             strProcessing = Left(strProcessing, strProcessing.Length - ("</" + Tag + ">").Length)
-            strProcessing = Right(strProcessing, strProcessing.Length - ("<" + Tag + ">").Length)
+            strProcessing = Mid(strProcessing, strProcessing.IndexOf(">") + 2)
         End If
         Return strProcessing
     End Function
@@ -17,8 +17,9 @@ Public Module XML
     ' of the surroundings of the XML tag in parameter.
     Public Function ReadSingleXMLTag(ByVal Source As String, ByVal Tag As String, ByVal OnlyInnerContent As Boolean) As String
         If Source Is Nothing Then Source = String.Empty
-        ' This one splits full XML-string to get the starting point of the Tag
-        Dim PartsByStartTag() As String = Source.Split(New String() {"<" + Tag}, StringSplitOptions.None)
+        ' This one splits full XML-string to get the starting point of the Tag; a longer
+        ' tag name that begins with Tag is not a start
+        Dim PartsByStartTag() As String = Text.RegularExpressions.Regex.Split(Source, "<" + Text.RegularExpressions.Regex.Escape(Tag) + "(?=[\s/>])")
         If PartsByStartTag.Length < 2 Then Throw New Exception(
             "Тэг " + Tag + " не найден в строке, переданной для разбора"
             )
@@ -53,8 +54,9 @@ Public Module XML
         ' own, in the order found.
         ReadMultipleXMLTags = New ObjectModel.Collection(Of String)
         If Source Is Nothing Then Source = String.Empty
-        ' This one splits full XML-string to get the starting point of the Tag
-        Dim PartsByStartTag() As String = Source.Split(New String() {"<" + Tag}, StringSplitOptions.None)
+        ' This one splits full XML-string to get the starting point of the Tag; a longer
+        ' tag name that begins with Tag is not a start
+        Dim PartsByStartTag() As String = Text.RegularExpressions.Regex.Split(Source, "<" + Text.RegularExpressions.Regex.Escape(Tag) + "(?=[\s/>])")
         If PartsByStartTag.Length < 2 Then Throw New Exception(
             "Тэг " + Tag + " не найден в строке, переданной для разбора"
             )
@@ -86,17 +88,16 @@ Public Module XML
     ' XML string.
     Public Function ReadXMLAttribute(ByVal Source As String, ByVal Attribute As String) As String
         If Source Is Nothing Then Source = String.Empty
-        ' Entity codes are turned back into plain characters before the attribute is searched.
-        Source = PrepareXMLContent(Source, False)
         ' Matches only the form Attribute="value" preceded by a space, with no spaces around "=",
         ' and takes the first such match.
         Dim AttrParts() As String = Source.Split(New String() {" " + Attribute + "="""}, StringSplitOptions.None)
         If AttrParts.Length < 2 Then Throw New Exception(
             "Атрибут «" + Attribute + "» не найден в строке, переданной для разбора"
             )
-        ' The value ends at the next double quote.
+        ' The value ends at the next double quote. Its entity codes are then turned back into
+        ' plain characters.
         AttrParts = (AttrParts(1)).Split(New String() {""""}, StringSplitOptions.None)
-        ReadXMLAttribute = AttrParts(0)
+        ReadXMLAttribute = PrepareXMLContent(AttrParts(0), False)
     End Function
 
     ' Процедура возвращает заголовок XML-документа; то есть первую строку документа, в 
@@ -126,7 +127,7 @@ Public Module XML
     Public Function PrepareXMLContent(ByVal InputString As String, _
                                       ByVal PlainToXMLorViceVersa As Boolean) As String
         Dim SpecialSymbols() As String = {"&", "<", ">", """", "'"}
-        Dim SpecialSymbolCodes() As String = {"&amp", "&lt", "&gt", "&quot", "&apos"}
+        Dim SpecialSymbolCodes() As String = {"&amp;", "&lt;", "&gt;", "&quot;", "&apos;"}
         ' Nothing is treated as an empty string.
         If InputString Is Nothing Then InputString = String.Empty
         PrepareXMLContent = InputString

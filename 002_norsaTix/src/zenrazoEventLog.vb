@@ -20,12 +20,14 @@ Public Class zenrazoEventLog
     ''' </summary>
     Private Function GenerateNextFileName(ByVal OriginalFullName As String, ByVal NumberOfFile As Integer) As String
         ' Получение расширения файла
-        Dim arrFileNameParts() As String = OriginalFullName.Split("\".ToCharArray)
+        Dim arrFileNameParts() As String = OriginalFullName.Split("\/".ToCharArray)
         Dim strFileNameWithoutPath As String = arrFileNameParts(arrFileNameParts.Length - 1)
         Dim arrFileNameAndFormat() As String = strFileNameWithoutPath.Split(".".ToCharArray)
         Dim strFileFormat As String = arrFileNameAndFormat(arrFileNameAndFormat.Length - 1)
         If strFileFormat.Length = strFileNameWithoutPath.Length Then
+            ' With no extension the whole name, path included, is kept, and no dot is added.
             strFileFormat = String.Empty
+            strFileNameWithoutPath = OriginalFullName
         Else
             ' Only the last ".ext" is cut, and it is cut from the full name, so the path is kept.
             strFileNameWithoutPath = Left(OriginalFullName, OriginalFullName.Length - (strFileFormat.Length + 1))
@@ -36,7 +38,7 @@ Public Class zenrazoEventLog
         ' Pads to four digits. Above 9999 the count passed to StrDup becomes negative and StrDup
         ' throws.
         strNumberOfNextFile = StrDup(4 - strNumberOfNextFile.Length, "0") + strNumberOfNextFile
-        Return strFileNameWithoutPath + strNumberOfNextFile + "." + strFileFormat
+        Return strFileNameWithoutPath + strNumberOfNextFile + If(strFileFormat = String.Empty, "", "." + strFileFormat)
     End Function
 
     Public Property TitlePrefix() As String
