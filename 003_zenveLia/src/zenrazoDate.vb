@@ -94,7 +94,7 @@ Public Class zenrazoDate
         '
         ' Теперь непосредственно форматирование в строку
         '
-        Return (StrDup("YYYY".Length - CStr(Me.Year).Length, "0") & CStr(Me.Year)) & _
+        Return (StrDup(Math.Max(0, "YYYY".Length - CStr(Me.Year).Length), "0") & CStr(Me.Year)) & _
            (Delimiter) & _
            (StrDup("MM".Length - CStr(Me.Month).Length, "0") & CStr(Me.Month)) & _
            (Delimiter) & _
