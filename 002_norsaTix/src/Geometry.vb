@@ -269,7 +269,7 @@ Public Module Geometry
                                      ByRef RotationAngle As Double, _
                                      ByRef Multiplyer As Double)
 
-        Dim PointAngleChange As Double
+        Dim PointAngleChange As Double, SourceDistance As Double
         Dim SourceCenterX As Double, SourceCenterY As Double, DestCenterX As Double, DestCenterY As Double, RotationAngleSummary As Double, i As Integer, SourceSubstract As New Point2D, DestSubstract As New Point2D, SourceBasePoint As New Point2D, DestBasePoint As New Point2D, PointCount As Integer
 
         ' Both arrays must have the same bounds because source and destination coordinates are
@@ -328,8 +328,9 @@ Public Module Geometry
             ' Each term is the ratio of a point's distance from the destination centre to its
             ' distance from the source centre; 2 before and 5 after gives 2.5.
             ' Dividing Doubles by zero does not throw, so a point on the source centre throws here.
-            Try : If Distance2D(SourceCenterX, SourceCenterY, SourcePoints(i + 0), SourcePoints(i + 1)) = 0 Then Throw New DivideByZeroException()
-                Multiplyer += Distance2D(DestCenterX, DestCenterY, DestPoints(i + 0), DestPoints(i + 1)) / Distance2D(SourceCenterX, SourceCenterY, SourcePoints(i + 0), SourcePoints(i + 1))
+            Try : SourceDistance = Distance2D(SourceCenterX, SourceCenterY, SourcePoints(i + 0), SourcePoints(i + 1))
+                If SourceDistance = 0 Then Throw New DivideByZeroException()
+                Multiplyer += Distance2D(DestCenterX, DestCenterY, DestPoints(i + 0), DestPoints(i + 1)) / SourceDistance
             Catch dbze As Exception : Multiplyer += 1 : End Try
         Next i
 
