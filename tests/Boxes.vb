@@ -14,9 +14,8 @@ Friend Module Boxes
                         Shown.Add(Box.Text & ": " & CStr(Text))
                         Dim NameBox = Box.Controls.OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
                         If NameBox IsNot Nothing And FileName IsNot Nothing Then
-                            ' Mono's dialog first checks the folder it stands in, which may be gone, so it moves
-                            ' to the root first; moving into the file's folder while it stands there can hang it.
-                            NameBox.Text = Path.GetPathRoot(FileName)
+                            ' Mono's dialog first checks the folder it stands in, which may be gone.
+                            NameBox.Text = Path.GetDirectoryName(FileName)
                             CType(Box.AcceptButton, Button).PerformClick()
                             NameBox.Text = FileName
                             FileName = Nothing
