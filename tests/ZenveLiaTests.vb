@@ -40,12 +40,15 @@ Public Class ZenveLiaTests
 
     <Fact>
     Public Sub GetExistingFileNameReturnsTheChosenFileAndThrowsOnCancel()
-        Dim Chosen = Path.GetTempFileName()
+        ' A folder of its own, so that the dialog is never left standing in the temporary folder,
+        ' where images would make Mono's dialog hang as it makes their thumbnails.
+        Dim Chosen = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName, "chosen.txt")
+        File.WriteAllText(Chosen, "")
         Dim Result As String = Nothing
         Boxes.Answer(Sub() Result = FileDialogs.GetExistingFileName("Выбор", "Все файлы|*.*", Nothing), Chosen)
         Assert.Equal(Chosen, Result)
         Boxes.Answer(Sub() Assert.Throws(Of Exception)(Function() FileDialogs.GetExistingFileName("Выбор", "Все файлы|*.*", Chosen)))
-        File.Delete(Chosen)
+        Directory.Delete(Path.GetDirectoryName(Chosen), True)
     End Sub
 
     <Fact>
