@@ -67,7 +67,6 @@ Friend Class frmConvert
 									 ByVal Offset As Integer) As Integer
 
 		Dim By1, By2, By3, By4 As Byte
-		Dim intTemp1, intTemp2, IntTemp3 As Integer
 		Dim Bse2 As Integer = 256
 		Dim Bse3 As Integer = Bse2 * 256
 		Dim Bse4 As Integer = Bse3 * 256
@@ -77,11 +76,7 @@ Friend Class frmConvert
 		By3 = arrBytes(Offset + 2)
 		By4 = arrBytes(Offset + 3)
 
-		intTemp1 = (By1 * Bse4)
-		intTemp2 = (By2 * Bse3)
-		IntTemp3 = (By3 * Bse2)
-
-		ReadAsBigEndian = intTemp1 + intTemp2 + IntTemp3 + By4
+		ReadAsBigEndian = By1 * Bse4 + By2 * Bse3 + By3 * Bse2 + By4
 
 	End Function
 
@@ -224,11 +219,11 @@ Friend Class frmConvert
 	Private Sub ConvertFiles()
 
 		Dim Records(-1) As RecData
-		Dim bytesSHP(-1), bytesSHX(-1), bytesDBF(-1), bytesPRJ(-1) As Byte
-		Dim FieldNamesOffset As Integer
-		Dim bytesNewSHX(-1), arrOldDBF(-1) As Byte
+		Dim bytesSHP(-1), bytesSHX(-1), bytesDBF(-1), bytesNewSHP(-1) As Byte
+		Dim DBFHeaderLength As Integer
+		Dim bytesNewSHX(-1), bytesNewDBF(-1) As Byte
 
-		Dim i, lngShpHeaderOffset, intCurrentRecHeaderLen, intCurrentRecOffset, intCurrentRecDataLen, intOffset, intCurrentDBFRecordLength, intNewDBFOffset As Integer
+		Dim i, intSHPFileLength, intCurrentRecContentLen, intCurrentRecOffset, intCurrentRecLength, intOffset, intCurrentDBFRecordLength, intNewDBFOffset As Integer
 		Dim boolHasSHX, boolHasDBF As Boolean
 		Dim intProgress As Integer
 		Dim lngDBFRecCount As Integer
@@ -238,22 +233,22 @@ Friend Class frmConvert
 			bytesSHP = My.Computer.FileSystem.ReadAllBytes(strSHPFileName & ".shp")
 			' Bytes 24-27 hold the file length in 16-bit words, so doubling gives bytes; 1000
 			' words means the records end at byte 2000.
-			lngShpHeaderOffset = 2 * (ReadAsBigEndian(bytesSHP, 24))
+			intSHPFileLength = 2 * (ReadAsBigEndian(bytesSHP, 24))
 
 			i = 1
 			intCurrentRecOffset = 100
-			Do Until intCurrentRecOffset >= lngShpHeaderOffset
+			Do Until intCurrentRecOffset >= intSHPFileLength
 				' Each record header stores its content length in 16-bit words at offset 4, so 28
 				' words is 56 bytes; adding the 8-byte header gives a 64-byte record.
-				intCurrentRecHeaderLen = ReadAsBigEndian(bytesSHP, intCurrentRecOffset + 4) * 2
-				intCurrentRecDataLen = 8 + intCurrentRecHeaderLen
+				intCurrentRecContentLen = ReadAsBigEndian(bytesSHP, intCurrentRecOffset + 4) * 2
+				intCurrentRecLength = 8 + intCurrentRecContentLen
 				' Records is 1-based and slot 0 stays empty, so Records.Length - 1 is the record
 				' count everywhere below.
 				ReDim Preserve Records(i)
 				Records(i).intRecOffset = intCurrentRecOffset
-				Records(i).intRecLength = intCurrentRecDataLen
+				Records(i).intRecLength = intCurrentRecLength
 				i += 1
-				intCurrentRecOffset += intCurrentRecDataLen
+				intCurrentRecOffset += intCurrentRecLength
 			Loop
 
 			If OptnConvertEntireFile.Checked = False Then
@@ -273,16 +268,16 @@ Friend Class frmConvert
 			End If
 
 			'Перенесём заголовок новых файлов по шаблону существующего:
-			ReDim bytesPRJ(99)
-			' bytesPRJ is the new SHP. It starts as a copy of the 100-byte main header, and in
-			' per-record mode records are appended to it.
+			ReDim bytesNewSHP(99)
+			' The new SHP starts as a copy of the 100-byte main header, and in per-record mode
+			' records are appended to it.
 			For i = 0 To 99
-				bytesPRJ(i) = bytesSHP(i)
+				bytesNewSHP(i) = bytesSHP(i)
 			Next
 			If CheckBoxConvert.Checked = True Then
 				' Byte 32 is the low byte of the shape type. Codes 3, 5, 13 and 15 fit in one
 				' byte, so only that byte is changed.
-				bytesPRJ(32) = ConvertGeometryType(bytesSHP(32))
+				bytesNewSHP(32) = ConvertGeometryType(bytesSHP(32))
 			End If
 
 			boolHasSHX = My.Computer.FileSystem.FileExists(strSHPFileName & ".shx")
@@ -303,10 +298,10 @@ Friend Class frmConvert
 				bytesDBF = My.Computer.FileSystem.ReadAllBytes(strSHPFileName & ".dbf")
 				' The DBF header length is little-endian at bytes 8-9. Only the header with its
 				' field descriptors is kept as the template for new tables.
-				FieldNamesOffset = bytesDBF(8) + bytesDBF(9) * 256
-				ReDim Preserve arrOldDBF(FieldNamesOffset - 1)
-				For i = 0 To FieldNamesOffset - 1
-					arrOldDBF(i) = bytesDBF(i)
+				DBFHeaderLength = bytesDBF(8) + bytesDBF(9) * 256
+				ReDim Preserve bytesNewDBF(DBFHeaderLength - 1)
+				For i = 0 To DBFHeaderLength - 1
+					bytesNewDBF(i) = bytesDBF(i)
 				Next
 			End If
 			'А здесь пишем в новые (в объявленные выше массивы):
@@ -322,34 +317,34 @@ Friend Class frmConvert
 					Next
 					' Record sizes do not change in whole-file mode, so the old index offsets and
 					' lengths stay valid and only the type byte differs.
-					My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_converted.shx", bytesNewSHX, False)
+					My.Computer.FileSystem.WriteAllBytes(strSHPFileName & constNewFilesPostFix & ".shx", bytesNewSHX, False)
 				End If
 
 				'Перенесём ещё и DBF-файл, просто потому, что могу:
 				If boolHasDBF = True Then
-					My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_converted.dbf", bytesDBF, False)
+					My.Computer.FileSystem.WriteAllBytes(strSHPFileName & constNewFilesPostFix & ".dbf", bytesDBF, False)
 				End If
 
 				'OK, а теперь то, для чего мы и затеяли всю эту малафью, ради чего код адаптировался из другой существующей проги, для чего задавали частные вопросы!
 				'ШЕЙПФАЙЛ!
 				intOffset = bytesSHP.Length
-				ReDim Preserve bytesPRJ(intOffset - 1)
+				ReDim Preserve bytesNewSHP(intOffset - 1)
 				For i = 100 To intOffset - 1
-					bytesPRJ(i) = bytesSHP(i)
+					bytesNewSHP(i) = bytesSHP(i)
 				Next
 				If CheckBoxConvert.Checked = True Then
 					For i = 1 To Records.Length - 1
 						' The shape type of each record sits right after its 8-byte record header.
 						intCurrentRecOffset = Records(i).intRecOffset + constGeometryIdentifierOffset
-						bytesPRJ(intCurrentRecOffset) = ConvertGeometryType(bytesSHP(intCurrentRecOffset))
+						bytesNewSHP(intCurrentRecOffset) = ConvertGeometryType(bytesSHP(intCurrentRecOffset))
 					Next
 				End If
-				My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_converted.shp", bytesPRJ, False)
+				My.Computer.FileSystem.WriteAllBytes(strSHPFileName & constNewFilesPostFix & ".shp", bytesNewSHP, False)
 
 			Else
 				'Будем копировать по одной записи:
 
-				Dim lngKatok As Integer
+				Dim intByteIndex As Integer
 				Dim j As Integer
 				Dim Incremento As Integer
 				lngDBFRecCount = 0
@@ -363,32 +358,32 @@ Friend Class frmConvert
 						Incremento = 1
 					End If
 					For j = arrRecordRange(i).intRangeStart To arrRecordRange(i).intRangeEnd Step Incremento
-						intCurrentRecDataLen = Records(j).intRecLength
+						intCurrentRecLength = Records(j).intRecLength
 						intCurrentRecOffset = Records(j).intRecOffset
-						intOffset = bytesPRJ.Length
+						intOffset = bytesNewSHP.Length
 						' intOffset is where this record starts in the new SHP. The array grows by
 						' exactly one record.
-						ReDim Preserve bytesPRJ(intOffset - 1 + intCurrentRecDataLen)
-						For lngKatok = 0 To intCurrentRecDataLen - 1
-							bytesPRJ(intOffset + lngKatok) = bytesSHP(intCurrentRecOffset + lngKatok)
+						ReDim Preserve bytesNewSHP(intOffset - 1 + intCurrentRecLength)
+						For intByteIndex = 0 To intCurrentRecLength - 1
+							bytesNewSHP(intOffset + intByteIndex) = bytesSHP(intCurrentRecOffset + intByteIndex)
 						Next
 						If CheckBoxConvert.Checked = True Then
-							bytesPRJ(intOffset + constGeometryIdentifierOffset) = ConvertGeometryType(bytesSHP(intCurrentRecOffset + constGeometryIdentifierOffset))
+							bytesNewSHP(intOffset + constGeometryIdentifierOffset) = ConvertGeometryType(bytesSHP(intCurrentRecOffset + constGeometryIdentifierOffset))
 						End If
 						If CheckSingleFile.Checked = False Then
 							' Each separate file has one record, numbered 1. The length is in
 							' words: a 100-byte header plus a 64-byte record is 164 bytes, which
 							' is stored as 82.
-							WriteAsBigEndian(bytesPRJ, intOffset, 1)
-							WriteAsBigEndian(bytesPRJ, 24, CInt(bytesPRJ.Length / 2))
-							My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_" & AddLeadingZeroes(j, 10) & ".shp", bytesPRJ, False)
+							WriteAsBigEndian(bytesNewSHP, intOffset, 1)
+							WriteAsBigEndian(bytesNewSHP, 24, CInt(bytesNewSHP.Length / 2))
+							My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_" & AddLeadingZeroes(j, 10) & ".shp", bytesNewSHP, False)
 							' Cutting back to 100 bytes leaves only the header, including any
 							' changed type byte, for the next record.
-							ReDim Preserve bytesPRJ(99)
+							ReDim Preserve bytesNewSHP(99)
 						Else
 							' In merged mode records are renumbered 1, 2, 3... in output order,
 							' whatever their source numbers.
-							WriteAsBigEndian(bytesPRJ, intOffset, intProgress)
+							WriteAsBigEndian(bytesNewSHP, intOffset, intProgress)
 						End If
 
 						If boolHasSHX = True Then
@@ -398,7 +393,7 @@ Friend Class frmConvert
 							ReDim Preserve bytesNewSHX(bytesNewSHX.Length - 1 + 2 * 4)
 							WriteAsBigEndian(bytesNewSHX, 24, CInt(bytesNewSHX.Length / 2))
 							WriteAsBigEndian(bytesNewSHX, bytesNewSHX.Length - 8, CInt(intOffset / 2))
-							WriteAsBigEndian(bytesNewSHX, bytesNewSHX.Length - 4, CInt((intCurrentRecDataLen - 8) / 2))
+							WriteAsBigEndian(bytesNewSHX, bytesNewSHX.Length - 4, CInt((intCurrentRecLength - 8) / 2))
 
 							If CheckSingleFile.Checked = False Then
 								My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_" & AddLeadingZeroes(j, 10) & ".shx", bytesNewSHX, False)
@@ -410,20 +405,20 @@ Friend Class frmConvert
 							' length + (j - 1) * record length; with 161 and 50, record 3 starts
 							' at byte 261.
 							intCurrentDBFRecordLength = bytesDBF(10) + bytesDBF(11) * 256
-							intNewDBFOffset = arrOldDBF.Length
-							ReDim Preserve arrOldDBF(intNewDBFOffset - 1 + intCurrentDBFRecordLength)
-							For lngKatok = 0 To intCurrentDBFRecordLength - 1
-								arrOldDBF(intNewDBFOffset + lngKatok) = bytesDBF(FieldNamesOffset + (j - 1) * intCurrentDBFRecordLength + lngKatok)
+							intNewDBFOffset = bytesNewDBF.Length
+							ReDim Preserve bytesNewDBF(intNewDBFOffset - 1 + intCurrentDBFRecordLength)
+							For intByteIndex = 0 To intCurrentDBFRecordLength - 1
+								bytesNewDBF(intNewDBFOffset + intByteIndex) = bytesDBF(DBFHeaderLength + (j - 1) * intCurrentDBFRecordLength + intByteIndex)
 							Next
 							If CheckSingleFile.Checked = False Then
 								' Bytes 4-7 hold the little-endian record count.
-								WriteAsLittleEndian(arrOldDBF, 4, 1)
+								WriteAsLittleEndian(bytesNewDBF, 4, 1)
 								' One byte is appended for the end-of-file marker 26 (0x1A). The
 								' table is then cut back to its header for the next record.
-								ReDim Preserve arrOldDBF(arrOldDBF.Length)
-								arrOldDBF(arrOldDBF.Length - 1) = 26
-								My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_" & AddLeadingZeroes(j, 10) & ".dbf", arrOldDBF, False)
-								ReDim Preserve arrOldDBF(FieldNamesOffset - 1)
+								ReDim Preserve bytesNewDBF(bytesNewDBF.Length)
+								bytesNewDBF(bytesNewDBF.Length - 1) = 26
+								My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_" & AddLeadingZeroes(j, 10) & ".dbf", bytesNewDBF, False)
+								ReDim Preserve bytesNewDBF(DBFHeaderLength - 1)
 							End If
 						End If
 						intProgress += 1
@@ -435,19 +430,19 @@ Friend Class frmConvert
 				' Merged output is written once after all ranges. A record named in two ranges is
 				' copied twice.
 				If CheckSingleFile.Checked = True Then
-					WriteAsBigEndian(bytesPRJ, 24, CInt(bytesPRJ.Length / 2))
-					My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_converted.shp", bytesPRJ, False)
+					WriteAsBigEndian(bytesNewSHP, 24, CInt(bytesNewSHP.Length / 2))
+					My.Computer.FileSystem.WriteAllBytes(strSHPFileName & constNewFilesPostFix & ".shp", bytesNewSHP, False)
 
 					If boolHasSHX = True Then
 						WriteAsBigEndian(bytesNewSHX, 24, CInt(bytesNewSHX.Length / 2))
-						My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_converted.shx", bytesNewSHX, False)
+						My.Computer.FileSystem.WriteAllBytes(strSHPFileName & constNewFilesPostFix & ".shx", bytesNewSHX, False)
 					End If
 
 					If boolHasDBF = True Then
-						WriteAsLittleEndian(arrOldDBF, 4, lngDBFRecCount)
-						ReDim Preserve arrOldDBF(arrOldDBF.Length)
-						arrOldDBF(arrOldDBF.Length - 1) = 26
-						My.Computer.FileSystem.WriteAllBytes(strSHPFileName & "_converted.dbf", arrOldDBF, False)
+						WriteAsLittleEndian(bytesNewDBF, 4, lngDBFRecCount)
+						ReDim Preserve bytesNewDBF(bytesNewDBF.Length)
+						bytesNewDBF(bytesNewDBF.Length - 1) = 26
+						My.Computer.FileSystem.WriteAllBytes(strSHPFileName & constNewFilesPostFix & ".dbf", bytesNewDBF, False)
 					End If
 				End If
 				UI.BannerRestore()
@@ -494,11 +489,11 @@ Friend Class frmConvert
 
 				FileWithReport.Open(strReportFileName)
 
-				Dim intCurrrentStringNumber As Integer
+				Dim intCurrentStringNumber As Integer
 				Dim strCurrentfileString As String
 				Dim arrWords() As String
-				For intCurrrentStringNumber = 1 To FileWithReport.StringCount
-					strCurrentfileString = CStr(FileWithReport.GetStringByNumber(intCurrrentStringNumber))
+				For intCurrentStringNumber = 1 To FileWithReport.StringCount
+					strCurrentfileString = FileWithReport.GetStringByNumber(intCurrentStringNumber)
 					strCurrentfileString = Replace(strCurrentfileString, vbTab, " ")
 					strCurrentfileString = Trim(strCurrentfileString)
 					If strCurrentfileString.Contains("нет простоты полигона") = True Then
@@ -535,11 +530,11 @@ Friend Class frmConvert
 
 						arrFileWithReportLines.Clear()
 
-						Dim intCurrrentStringNumber As Integer
+						Dim intCurrentStringNumber As Integer
 						Dim strCurrentLine As String
 						Dim arrWords() As String
-						For intCurrrentStringNumber = 0 To arrClipboardLines.GetUpperBound(0)
-							strCurrentLine = arrClipboardLines(intCurrrentStringNumber)
+						For intCurrentStringNumber = 0 To arrClipboardLines.GetUpperBound(0)
+							strCurrentLine = arrClipboardLines(intCurrentStringNumber)
 							strCurrentLine = Replace(strCurrentLine, vbTab, " ")
 							strCurrentLine = Trim(strCurrentLine)
 							If strCurrentLine.Contains("нет простоты полигона") = True Then
