@@ -28,7 +28,7 @@ Public Module Geometry
         Dim deltaX As Double = x2 - x1
         Dim deltaY As Double = y2 - y1
         If deltaX = 0 And deltaY = 0 Then Return 0 'если совпадают, избегаем ненужных вычислений
-        Return sqrt(deltaX * deltaX + deltaY * deltaY)
+        Return Sqrt(deltaX * deltaX + deltaY * deltaY)
     End Function
 
     ''' <summary> Вычисляет угол направления от первой точки ко второй; если точки совпадают, выдаёт ошибку </summary>
@@ -60,12 +60,12 @@ Public Module Geometry
 
         ' Both differences are non-zero here, so the quotient is defined and the angle lies
         ' strictly between 0 and 90 degrees.
-        Dim TanAngle As Double = System.Math.Atan(Abs(p2y - p1y) / Abs(p2x - p1x)) 'угол между точками в радианах по модулю
+        Dim AngleInRadians As Double = System.Math.Atan(Abs(p2y - p1y) / Abs(p2x - p1x)) 'угол между точками в радианах по модулю
         ' From (0,0): (1,1) gives 45, (-1,1) gives 135, (-1,-1) gives 225 and (1,-1) gives 315.
-        If p2x > p1x And p2y > p1y Then Return TanAngle * 180 / PI  'первый квадрант, радианы перевод в градусы
-        If p2x < p1x And p2y > p1y Then Return 180 - TanAngle * 180 / PI 'второй квадрант
-        If p2x < p1x And p2y < p1y Then Return 180 + TanAngle * 180 / PI 'третий квадрант
-        If p2x > p1x And p2y < p1y Then Return 360 - TanAngle * 180 / PI 'четвёртый квадрант
+        If p2x > p1x And p2y > p1y Then Return AngleInRadians * 180 / PI  'первый квадрант, радианы перевод в градусы
+        If p2x < p1x And p2y > p1y Then Return 180 - AngleInRadians * 180 / PI 'второй квадрант
+        If p2x < p1x And p2y < p1y Then Return 180 + AngleInRadians * 180 / PI 'третий квадрант
+        If p2x > p1x And p2y < p1y Then Return 360 - AngleInRadians * 180 / PI 'четвёртый квадрант
     End Function
 
     ''' <summary>
@@ -155,69 +155,69 @@ Public Module Geometry
         'также не считает пересечением касание концевыми точками
 
 
-        Dim PlaneBisq, PlaneBiscube, LineAone, LineAtwo, LineB, LineC, ResultOfPlane As Double
-        Dim WhereLaysInPlaneOneX, WhereLaysInPlaneOneY, WhereLaysInPlaneTwoX, WhereLaysInPlaneTwoY As Double
+        Dim FirstLineNormalLength, SecondLineNormalLength, LineA, LineB, LineC, DistancesProduct As Double
+        Dim P1DistanceToSecondLine, P2DistanceToSecondLine, P3DistanceToFirstLine, P4DistanceToFirstLine As Double
 
         'коэффициенты уравнения прямой ax+by+c=0 для второго отрезка
-        LineAone = P3.Y - P4.Y
+        LineA = P3.Y - P4.Y
         LineB = P4.X - P3.X
         LineC = P3.X * P4.Y - P4.X * P3.Y
         'проверка совпадения концевых точек второго отрезка
-        PlaneBiscube = Distance2D(LineAone, LineB, 0, 0)
-        If PlaneBiscube = 0 Then Throw New Exception("Пересечение отрезков: Конечные точки второго отрезка совпадают.")
+        SecondLineNormalLength = Distance2D(LineA, LineB, 0, 0)
+        If SecondLineNormalLength = 0 Then Throw New Exception("Пересечение отрезков: Конечные точки второго отрезка совпадают.")
         'приведение уравнения к виду с неположительным свободным членом
         If LineC > 0 Then
-            LineAone = -LineAone
+            LineA = -LineA
             LineB = -LineB
             LineC = -LineC
         End If
         'проверка, не лежит ли начальная точка первого отрезка на линии второго отрезка
-        WhereLaysInPlaneOneX = (LineAone * P1.X + LineB * P1.Y + LineC) / PlaneBiscube
-        If Abs(WhereLaysInPlaneOneX) < 0.000001 Then
+        P1DistanceToSecondLine = (LineA * P1.X + LineB * P1.Y + LineC) / SecondLineNormalLength
+        If Abs(P1DistanceToSecondLine) < 0.000001 Then
             Throw New Exception("Пересечение отрезков: Начальная точка первого отрезка лежит на линии второго отрезка.")
         End If
         'проверка, не лежит ли конечная точка первого отрезка на линии второго отрезка
-        WhereLaysInPlaneOneY = (LineAone * P2.X + LineB * P2.Y + LineC) / PlaneBiscube
-        If Abs(WhereLaysInPlaneOneY) < 0.000001 Then
+        P2DistanceToSecondLine = (LineA * P2.X + LineB * P2.Y + LineC) / SecondLineNormalLength
+        If Abs(P2DistanceToSecondLine) < 0.000001 Then
             Throw New Exception("Пересечение отрезков: Конечная точка первого отрезка лежит на линии второго отрезка.")
         End If
         'концы первого отрезка должны лежать по разные стороны от линии второго
-        ResultOfPlane = WhereLaysInPlaneOneX * WhereLaysInPlaneOneY
-        If ResultOfPlane > 0 Then
+        DistancesProduct = P1DistanceToSecondLine * P2DistanceToSecondLine
+        If DistancesProduct > 0 Then
             Throw New Exception("Пересечение отрезков: Отрезки не пересекаются.")
         End If
         'коэффициенты уравнения прямой ax+by+c=0 для первого отрезка
-        LineAtwo = P1.Y - P2.Y
+        LineA = P1.Y - P2.Y
         LineB = P2.X - P1.X
         LineC = P1.X * P2.Y - P2.X * P1.Y
         'проверка совпадения концевых точек первого отрезка
-        PlaneBisq = Distance2D(LineAtwo, LineB, 0, 0)
-        If PlaneBisq = 0 Then Throw New Exception("Пересечение отрезков: Конечные точки первого отрезка совпадают.")
+        FirstLineNormalLength = Distance2D(LineA, LineB, 0, 0)
+        If FirstLineNormalLength = 0 Then Throw New Exception("Пересечение отрезков: Конечные точки первого отрезка совпадают.")
         'приведение уравнения к виду с неположительным свободным членом
         If LineC > 0 Then
-            LineAtwo = -LineAtwo
+            LineA = -LineA
             LineB = -LineB
             LineC = -LineC
         End If
         'проверка, не лежит ли начальная точка второго отрезка на линии первого отрезка
-        WhereLaysInPlaneTwoX = (LineAtwo * P3.X + LineB * P3.Y + LineC) / PlaneBisq
-        If Abs(WhereLaysInPlaneTwoX) < 0.000001 Then
+        P3DistanceToFirstLine = (LineA * P3.X + LineB * P3.Y + LineC) / FirstLineNormalLength
+        If Abs(P3DistanceToFirstLine) < 0.000001 Then
             Throw New Exception("Пересечение отрезков: Начальная точка второго отрезка лежит на линии первого отрезка.")
         End If
         'проверка, не лежит ли конечная точка второго отрезка на линии первого отрезка
-        WhereLaysInPlaneTwoY = (LineAtwo * P4.X + LineB * P4.Y + LineC) / PlaneBisq
-        If Abs(WhereLaysInPlaneTwoY) < 0.000001 Then
+        P4DistanceToFirstLine = (LineA * P4.X + LineB * P4.Y + LineC) / FirstLineNormalLength
+        If Abs(P4DistanceToFirstLine) < 0.000001 Then
             Throw New Exception("Пересечение отрезков: Конечная точка второго отрезка лежит на линии первого отрезка.")
         End If
         'концы второго отрезка должны лежать по разные стороны от линии первого
-        ResultOfPlane = WhereLaysInPlaneTwoX * WhereLaysInPlaneTwoY
-        If ResultOfPlane > 0 Then
+        DistancesProduct = P3DistanceToFirstLine * P4DistanceToFirstLine
+        If DistancesProduct > 0 Then
             Throw New Exception("Пересечение отрезков: Отрезки не пересекаются.")
         End If
         'пересечение есть, вычисляем, где оно
-        If WhereLaysInPlaneTwoX < 0 Then : WhereLaysInPlaneTwoX = -WhereLaysInPlaneTwoX : Else : WhereLaysInPlaneTwoY = -WhereLaysInPlaneTwoY : End If
+        If P3DistanceToFirstLine < 0 Then : P3DistanceToFirstLine = -P3DistanceToFirstLine : Else : P4DistanceToFirstLine = -P4DistanceToFirstLine : End If
         Dim Result As New Point2D
-        Dim PartOfLine As Double = WhereLaysInPlaneTwoX / (WhereLaysInPlaneTwoX + WhereLaysInPlaneTwoY)
+        Dim PartOfLine As Double = P3DistanceToFirstLine / (P3DistanceToFirstLine + P4DistanceToFirstLine)
         With Result
             .X = P3.X + (P4.X - P3.X) * PartOfLine
             .Y = P3.Y + (P4.Y - P3.Y) * PartOfLine
@@ -270,7 +270,7 @@ Public Module Geometry
                                      ByRef Multiplyer As Double)
 
         Dim PointAngleChange As Double, SourceDistance As Double
-        Dim SourceCenterX As Double, SourceCenterY As Double, DestCenterX As Double, DestCenterY As Double, RotationAngleSummary As Double, i As Integer, SourceSubstract As New Point2D, DestSubstract As New Point2D, SourceBasePoint As New Point2D, DestBasePoint As New Point2D, PointCount As Integer
+        Dim SourceCenterX As Double, SourceCenterY As Double, DestCenterX As Double, DestCenterY As Double, RotationAngleSummary As Double, i As Integer, SourceCurrentPoint As New Point2D, DestCurrentPoint As New Point2D, SourceBasePoint As New Point2D, DestBasePoint As New Point2D, PointCount As Integer
 
         ' Both arrays must have the same bounds because source and destination coordinates are
         ' paired by index.
@@ -308,12 +308,12 @@ Public Module Geometry
         'найдём суммарное изменение угла между точками
         For i = LBound(SourcePoints, 1) + 1 To UBound(SourcePoints, 1) Step 2
             SourceBasePoint.X = SourceCenterX : SourceBasePoint.Y = SourceCenterY
-            SourceSubstract.X = SourcePoints(i + 0) : SourceSubstract.Y = SourcePoints(i + 1)
+            SourceCurrentPoint.X = SourcePoints(i + 0) : SourceCurrentPoint.Y = SourcePoints(i + 1)
             DestBasePoint.X = DestCenterX : DestBasePoint.Y = DestCenterY
-            DestSubstract.X = DestPoints(i + 0) : DestSubstract.Y = DestPoints(i + 1)
+            DestCurrentPoint.X = DestPoints(i + 0) : DestCurrentPoint.Y = DestPoints(i + 1)
             ' A point that coincides with a centre makes the angle function throw. It then adds
             ' zero but still counts in the divisor below.
-            Try : PointAngleChange = AngleBetweenTwoPointsInDegrees(DestBasePoint, DestSubstract) - AngleBetweenTwoPointsInDegrees(SourceBasePoint, SourceSubstract)
+            Try : PointAngleChange = AngleBetweenTwoPointsInDegrees(DestBasePoint, DestCurrentPoint) - AngleBetweenTwoPointsInDegrees(SourceBasePoint, SourceCurrentPoint)
                 ' Each change is brought into (-180, 180], so a turn past 0 degrees is not 360 off.
                 If PointAngleChange > 180 Then PointAngleChange -= 360
                 If PointAngleChange <= -180 Then PointAngleChange += 360
