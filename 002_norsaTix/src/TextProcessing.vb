@@ -9,22 +9,22 @@ Public Module TextProcessing
     ''' то он прекращает складывать строку вообще без завершения такового.
     ''' </summary>
     ''' <param name="CharsArray">Массив символов, которые требуется собрать в одной строке</param>
-    ''' <returns>строка, собранная из символов massiva CharsArray</returns>
+    ''' <returns>строка, собранная из символов массива CharsArray</returns>
     Public Function CharsArrayToString(ByVal CharsArray() As Char) As String
         Dim I As Integer
-        Dim Ns As String = String.Empty
+        Dim ReturningValue As String = String.Empty
 
         ' A Nothing array gives an empty string rather than an error.
-        If CharsArray Is Nothing Then Return Ns
+        If CharsArray Is Nothing Then Return ReturningValue
 
         For I = 0 To CharsArray.Length - 1
             ' Copying stops at the first null character, and everything after it is dropped. This
             ' suits fixed-size buffers padded with nulls: {"A","B",Chr(0),"C"} gives "AB".
             If Asc(CharsArray(I)) <= 0 Then Exit For
-            Ns += CharsArray(I)
+            ReturningValue += CharsArray(I)
         Next I
 
-        Return Ns
+        Return ReturningValue
     End Function
 
     ''' <summary>
@@ -39,13 +39,13 @@ Public Module TextProcessing
     ''' <returns>Строка, содержащая правильное имя файла или папки в ОС Windows.</returns>
     Public Function GetProperFileName(ByVal FileName As String, ByVal PlaceholderForImproperCharacters As String) As String
         ' Список недопустимых в имени файла и папки в ОС Windows символов: \/:*?"<>|
-        Dim Ns As String = FileName
+        Dim ReturningValue As String = FileName
         Dim Denieds() As String = {"/", "\", ":", "*", "?", """", "<", ">", "|"}
         Dim I As Integer
 
         ' Select Case compares with the VB string "=", which treats Nothing as equal to
         ' String.Empty, so a Nothing name throws here too.
-        Select Case Ns
+        Select Case ReturningValue
             Case String.Empty
                 Throw New Exception("Строка, переданная в качестве имени файла или папки, имеет нулевую длину")
             Case Else
@@ -54,28 +54,28 @@ Public Module TextProcessing
         ' Each denied character is replaced everywhere by the placeholder. For example, "a:b?c"
         ' with "_" gives "a_b_c".
         For I = 0 To Denieds.Length - 1
-            Do While Ns.Contains(Denieds(I))
-                Ns = Ns.Replace(Denieds(I), PlaceholderForImproperCharacters)
+            Do While ReturningValue.Contains(Denieds(I))
+                ReturningValue = ReturningValue.Replace(Denieds(I), PlaceholderForImproperCharacters)
                 ' A placeholder that holds the symbol puts it back, so one pass is all then.
                 If InStr(PlaceholderForImproperCharacters, Denieds(I)) > 0 Then Exit Do
             Loop
         Next I
         ' The result can only be empty if the placeholder is empty and every character was denied.
         ' Callers get an exception instead of an empty name.
-        Select Case Ns
+        Select Case ReturningValue
             Case String.Empty
                 Throw New Exception("Все символы переданной строки являются недопустимыми в имени файла или папки")
             Case Else
                 ' do nothing
         End Select
-        Return Ns
+        Return ReturningValue
     End Function
 
     ''' <summary>
     ''' Функция убирает из переданной строки все пробельные символы — пробел и символ табуляции.
     ''' Фейс-контроля нет.
     ''' </summary>
-    ''' <param name="TheString">Строка, из которой требуется убрать пробельные симовлы.
+    ''' <param name="TheString">Строка, из которой требуется убрать пробельные символы.
     ''' Если передан пустой объект строки, то возвращается пустое же значение.</param>
     ''' <returns>Строка с вычищенными пробелами. Это будет проверенный пустой объект.</returns>
     Public Function RemoveSpacesFromString(ByVal TheString As String, ByVal PlaceholderForImproperCharacters As String) As String
@@ -143,7 +143,7 @@ Public Module TextProcessing
     ''' Значения NULL проверяются и обрабатываются корректно.
     ''' </summary>
     ''' <param name="OriginalString">Строка, из которой требуется удалить скобки. Это будет корректный объект.</param>
-    ''' <param name="LeftBracket">Левая гранича анализируемой подстроки. Если передан нулевой символ, то он преобразуется в пустую строку.</param>
+    ''' <param name="LeftBracket">Левая граница анализируемой подстроки. Если передан нулевой символ, то он преобразуется в пустую строку.</param>
     ''' <param name="RightBracket">Правая граница анализируемой подстроки. Если передан нулевой символ, то он преобразуется в пустую строку.</param>
     Public Function UnBrace(ByVal OriginalString As String, ByVal LeftBracket As String, ByVal RightBracket As String) As String
         ' Все значения преобразуются в не-NULL-значения, чтобы ниже по процедуре строковые функции работали корректно.
@@ -191,7 +191,6 @@ Public Module TextProcessing
 
         Dim i As Integer
         Dim x As Integer
-        Dim y As Integer
         Dim ReturningValue(-1) As String
         Dim tempStringsArray(-1) As String
         Dim tempDelimitersPointersArray(-1) As Integer
@@ -282,7 +281,7 @@ Public Module TextProcessing
         ' False означает, что строка не найдена в контейнерах нужного уровня.
         Dim blStringContainer As Boolean = False
 
-        ' Строка, заполненная понимвольно
+        ' Строка, заполненная посимвольно
         Dim stringFilled As String = String.Empty
 
         ' Защита от неправильного использования функции
@@ -313,18 +312,18 @@ Public Module TextProcessing
                     ' gives "c".
                     If intCurrentEnclosureLevel >= EnclosureLevel Then
                         ' Если текущий символ — первая открывающая скобка опознанного 
-                        ' уровня вложения в порядке их карчания, то соответствующий 
-                        ' блок таки найден, и посмвольная запись в него может быть
+                        ' уровня вложения в порядке их следования, то соответствующий 
+                        ' блок таки найден, и посимвольная запись в него может быть
                         ' начата
                         If Not (blStringContainer) Then
                             ' Если посимвольная запись ещё не началась, то значит, что
                             ' символ открывающей скобки нужного уровня — первый, поэтому
-                            ' строку можно посимвольной очистить на будущее.
+                            ' строку можно очистить на будущее.
                             stringFilled = String.Empty
                         End If
-                        ' Текущий символадляется символ открывающей скобки 
-                        ' нужного уровня, и поэтому точно знаем, что посимвольная 
-                        ' добавление строки в далеко для получения её текстового 
+                        ' Текущий символ является символом открывающей скобки 
+                        ' нужного уровня, и поэтому точно знаем, что посимвольное 
+                        ' заполнение строки для получения её текстового 
                         ' содержимого уже точно начато.
                         blStringContainer = True
                     End If
@@ -405,10 +404,10 @@ Public Module TextProcessing
     End Function
 
     ''' <summary>
-    ''' Проверяет, отвечает ли строка Name свойствам имени аттрибуциккй графики МИФ
+    ''' Проверяет, отвечает ли строка Name свойствам имени поля атрибутов графики МИФ
     ''' </summary>
     ''' <param name="Name">Имя, которое подлежит проверке</param>
-    ''' <returns>Возвращает True, если строка отвечает требованиям имени аттрибуциккй графики МИФ.</returns>
+    ''' <returns>Возвращает True, если строка отвечает требованиям имени поля атрибутов графики МИФ.</returns>
     Public Function ProperMifFieldName(ByVal Name As String) As Boolean
         If Name Is Nothing Then Return False
         Dim intFieldNameLength As Integer = Name.Length

@@ -45,9 +45,9 @@ Public Module XML
         Return FinalPart
     End Function
 
-    ' The next function gets all instances of a Multituted XML tag with the name "Tag"
+    ' The next function gets all instances of a repeated XML tag with the name "Tag"
     ' from the XML string given with "Source" string variable. The OnlyInnerContent
-    ' variable shows if that should be the "least-interfered" version of the surroung-
+    ' variable shows if that should be the "least-interfered" version of the surround-
     ' ings of the XML tag in parameter.
     Public Function ReadMultipleXMLTags(ByVal Source As String, ByVal Tag As String, ByVal OnlyInnerContent As Boolean) As ObjectModel.Collection(Of String)
         ' The collection is returned through the function name. Each start tag is handled on its

@@ -2,7 +2,7 @@
 ''' Text log split into numbered files of about 1,000,000 bytes each, written in code page 1251.
 ''' </summary>
 Public Class zenrazoEventLog
-    ' Максимальный размер зписываемого файла
+    ' Максимальный размер записываемого файла
     Private Const constLogFileMaxSize As Int64 = 1000000
     Private Const constNumberOfFirstLogFile As Integer = 1
 
@@ -56,7 +56,6 @@ Public Class zenrazoEventLog
 
         Me.strLogFileFullName = LogFileFullName
         Dim intFileNumber As Integer = constNumberOfFirstLogFile
-        Dim tempBoolLoop As Boolean = True
 
         ' Circle through the files with name built with GenerateNextFileName() 
         ' until find that does not exist. When a file is no more, this said file
@@ -99,7 +98,7 @@ Public Class zenrazoEventLog
     End Sub
 
     Public Sub LogEvent(ByVal strTitle As String, ByVal strEvent As String)
-        Dim strEventWithXMLTags As String = strTitlePrefix + strTitle + vbCrLf + strEvent + vbCrLf
+        Dim strEventWithTitle As String = strTitlePrefix + strTitle + vbCrLf + strEvent + vbCrLf
         Try
             ' The size is checked before writing, so a file can exceed the limit by one entry
             ' before the next number is used.
@@ -118,7 +117,7 @@ Public Class zenrazoEventLog
                          "======================" + vbCrLf +
                          "Сообщение, не записанное в файл отчёта, выводится ниже:" + vbCrLf +
                          vbCrLf +
-                         strEventWithXMLTags +
+                         strEventWithTitle +
                          vbCrLf +
                          "======================" + vbCrLf +
                          "ЧТОБЫ ПОСЛЕДУЮЩИЕ СООБЩЕНИЯ НЕ ВЫВОДИЛИСЬ НА ЭКРАН, нажмите кнопку «Отмена» (Cancel).",
@@ -135,7 +134,7 @@ Public Class zenrazoEventLog
             ' Append is True, so each event is added to the end of the current file.
             My.Computer.FileSystem.WriteAllText(
                 GenerateNextFileName(Me.strLogFileFullName, Me.intLogFileNumber),
-                strEventWithXMLTags,
+                strEventWithTitle,
                 True,
                 Me.objEncoding
             )
@@ -148,7 +147,7 @@ Public Class zenrazoEventLog
                          "======================" + vbCrLf +
                          "Сообщение, не записанное в файл отчёта, выводится ниже:" + vbCrLf +
                          vbCrLf +
-                         strEventWithXMLTags +
+                         strEventWithTitle +
                          vbCrLf +
                          "======================" + vbCrLf +
                          "ЧТОБЫ ПОСЛЕДУЮЩИЕ СООБЩЕНИЯ НЕ ВЫВОДИЛИСЬ НА ЭКРАН, нажмите кнопку «Отмена» (Cancel).",
